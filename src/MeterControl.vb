@@ -114,7 +114,7 @@ Public Class MeterControl
     ''' so the connected flag shows that a Master was created, not that the meter replied.
     ''' </summary>
     Public Sub ConnectToModbusMeter()
-        MBMaster = New Master(ModbusSlaveIPAddress, 502)
+        MBMaster = New Master(ModbusSlaveIPAddress, ModbusSlavePort)
         AddHandler MBMaster.OnResponseData, AddressOf MBmaster_OnResponseData
         AddHandler MBMaster.OnException, AddressOf MBmaster_OnException
         If MBMaster IsNot Nothing Then
@@ -159,6 +159,7 @@ Public Class MeterControl
 
         If Me.InvokeRequired Then
             Me.BeginInvoke(New Master.ExceptionData(AddressOf MBmaster_OnException), ModbusFunctionCode, ModbusFunction, ModbusException)
+            Exit Sub
         End If
 
         Message = "Modbus says error: "
@@ -186,6 +187,7 @@ Public Class MeterControl
             Case 253
                 Message = Message + "Not connected!"
         End Select
+        MsgBox(Message, MsgBoxStyle.Critical)
     End Sub
 
     ''' <summary>
