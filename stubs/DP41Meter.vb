@@ -5,6 +5,7 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
+Imports ModbusTCP
 
 Public Class DP41Meter
 
@@ -61,9 +62,9 @@ Public Class DP41Meter
 
     Private Sub Answer(ByVal stream As NetworkStream)
         Dim header(6) As Byte
-        While ReadAll(stream, header)
+        While Master.ReadAll(stream, header)
             Dim pdu(header(4) * 256 + header(5) - 2) As Byte
-            If Not ReadAll(stream, pdu) Then Exit While
+            If Not Master.ReadAll(stream, pdu) Then Exit While
             Dim reply As Byte()
             If pdu(0) <> 3 Then
                 reply = {CByte(pdu(0) Or &H80), 1}
@@ -79,16 +80,5 @@ Public Class DP41Meter
             stream.Write(frame, 0, frame.Length)
         End While
     End Sub
-
-    ' False when the master has closed the connection.
-    Private Shared Function ReadAll(ByVal stream As NetworkStream, ByVal buffer As Byte()) As Boolean
-        Dim done As Integer = 0
-        While done < buffer.Length
-            Dim n As Integer = stream.Read(buffer, done, buffer.Length - done)
-            If n = 0 Then Return False
-            done += n
-        End While
-        Return True
-    End Function
 
 End Class

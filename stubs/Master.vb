@@ -63,12 +63,18 @@ Namespace ModbusTCP
             Try
                 Dim stream As NetworkStream = client.GetStream()
                 stream.Write(request, 0, request.Length)
-                Dim header As Byte() = ReadExactly(stream, 7)
-                Dim pdu As Byte() = ReadExactly(stream, header(4) * 256 + header(5) - 1)
-                If (pdu(0) And &H80) <> 0 Then Return pdu(1)
-                values = New Byte(pdu(1) - 1) {}
-                Array.Copy(pdu, 2, values, 0, values.Length)
-                Return 0
+                Dim header(6) As Byte
+                If ReadAll(stream, header) Then
+                    Dim pdu(header(4) * 256 + header(5) - 2) As Byte
+                    If ReadAll(stream, pdu) Then
+                        If (pdu(0) And &H80) <> 0 Then Return pdu(1)
+                        values = New Byte(pdu(1) - 1) {}
+                        Array.Copy(pdu, 2, values, 0, values.Length)
+                        Return 0
+                    End If
+                End If
+                client.Close()
+                Return CONNECTION_LOST
             Catch ex As IOException When TypeOf ex.InnerException Is SocketException AndAlso
                                          CType(ex.InnerException, SocketException).SocketErrorCode = SocketError.TimedOut
                 client.Close()
@@ -79,15 +85,15 @@ Namespace ModbusTCP
             End Try
         End Function
 
-        Private Shared Function ReadExactly(ByVal stream As NetworkStream, ByVal count As Integer) As Byte()
-            Dim buffer(count - 1) As Byte
+        ' False when the other side has closed the connection. The meter stand-in reads with it too.
+        Friend Shared Function ReadAll(ByVal stream As NetworkStream, ByVal buffer As Byte()) As Boolean
             Dim done As Integer = 0
-            While done < count
-                Dim n As Integer = stream.Read(buffer, done, count - done)
-                If n = 0 Then Throw New IOException("The connection was closed.")
+            While done < buffer.Length
+                Dim n As Integer = stream.Read(buffer, done, buffer.Length - done)
+                If n = 0 Then Return False
                 done += n
             End While
-            Return buffer
+            Return True
         End Function
 
     End Class
