@@ -110,13 +110,23 @@ Public Class MeterControl
     End Property
 
     ''' <summary>
-    ''' Handlers are attached to each new Master that this creates. MeterConnected is set only here,
-    ''' so the connected flag shows that a Master was created, not that the meter replied.
+    ''' Handlers are attached to each new Master that this creates, and taken off the one it replaces.
+    ''' MeterConnected is set true here once a Master is created, and false when the Master reports
+    ''' that it is not connected, has lost the connection or timed out.
     ''' </summary>
     Public Sub ConnectToModbusMeter()
-        MBMaster = New Master(ModbusSlaveIPAddress, ModbusSlavePort)
-        AddHandler MBMaster.OnResponseData, AddressOf MBmaster_OnResponseData
-        AddHandler MBMaster.OnException, AddressOf MBmaster_OnException
+        If MBMaster IsNot Nothing Then
+            RemoveHandler MBMaster.OnResponseData, AddressOf MBmaster_OnResponseData
+            RemoveHandler MBMaster.OnException, AddressOf MBmaster_OnException
+            MBMaster.Dispose()
+        End If
+        Try
+            MBMaster = New Master(ModbusSlaveIPAddress, ModbusSlavePort)
+            AddHandler MBMaster.OnResponseData, AddressOf MBmaster_OnResponseData
+            AddHandler MBMaster.OnException, AddressOf MBmaster_OnException
+        Catch ex As Exception
+            MBMaster = Nothing
+        End Try
         If MBMaster IsNot Nothing Then
             'No errors connecting, let's set the MeterConnected flag true
             MeterConnected = True
@@ -187,6 +197,7 @@ Public Class MeterControl
             Case 253
                 Message = Message + "Not connected!"
         End Select
+        If ModbusException >= 253 Then MeterConnected = False
         MsgBox(Message, MsgBoxStyle.Critical)
     End Sub
 

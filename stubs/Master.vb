@@ -7,6 +7,7 @@ Imports System.Threading
 Namespace ModbusTCP
 
     Public Class Master
+        Implements IDisposable
 
         Public Delegate Sub ResponseData(ByVal id As UShort, ByVal func As Byte, ByVal values As Byte())
         Public Delegate Sub ExceptionData(ByVal id As UShort, ByVal func As Byte, ByVal exception As Byte)
@@ -55,6 +56,10 @@ Namespace ModbusTCP
                 values = Nothing
                 RaiseEvent OnException(id, READ_HOLDING_REGISTER, code)
             End If
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            client.Close()
         End Sub
 
         ' Returns 0 with the reply's data in values, or the exception code.

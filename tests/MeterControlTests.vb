@@ -117,6 +117,8 @@ Public Class MeterControlTests
             host.Click("Get Reading from Meter")
             host.WaitFor(Function() False, 1.5)
             Assert.Equal("Modbus says error: Connection is lost!", host.Dialogs.Single())
+            Assert.False(host.Meter.MeterConnected)
+            Assert.Equal("NO CONN", host.Label("lblConnectionState").Text)
             Assert.Equal("01234.5", host.Digits.DigitText)
             Assert.Equal(1234.5F, host.Meter.MeterReading)
         End Using
