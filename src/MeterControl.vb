@@ -150,9 +150,8 @@ Public Class MeterControl
             Me.BeginInvoke(New Master.ResponseData(AddressOf MBmaster_OnResponseData), ModbusFunctionCode, ModbusFunction, byteValues)
             Exit Sub
         End If
-        Dim mbFunctionCode As UInt16 = ModbusFunctionCode
 
-        Select Case mbFunctionCode
+        Select Case ModbusFunctionCode
             Case 3 'Function code 3 returns holding registers.  Write the value to the display
                 DigitalDisplayControl1.DigitText = GetOmegaValueFromByteArray(byteValues)
 
@@ -215,8 +214,6 @@ Public Class MeterControl
 
     'Read one holding register - the @ function code = 3
     Private Sub AsyncReadHoldReg(ByVal StartAddress As UInt16)
-        Dim values As Byte() = Nothing
-
         'Read 1 holding register - this is the analog value
         MBMaster.ReadHoldingRegister(3, StartAddress, 1)
     End Sub
@@ -373,7 +370,7 @@ Public Class MeterControl
 
         ' This runs only after a 4-byte reply. When the length check fails, MeterReading keeps the
         ' previous value.
-        msngMeterReading = CType(bitmask * scalingFactor, Single)
+        msngMeterReading = bitmask * scalingFactor
 
         'Meter readings will have between 3 and 7 digits, depending on the scaling factor.  Format the value accordingly
         Dim returnValue As String = "000000000" & msngMeterReading.ToString(decimalDisplay)
