@@ -152,7 +152,7 @@ Public Class MeterControl
         End If
 
         Select Case ModbusFunctionCode
-            Case 3 'Function code 3 returns holding registers.  Write the value to the display
+            Case MODBUS_FUNCTION_CODE 'Function code 3 returns holding registers.  Write the value to the display
                 DigitalDisplayControl1.DigitText = GetOmegaValueFromByteArray(byteValues)
 
             ' Code 255 is accepted without any change to the display, so the last good reading
@@ -208,14 +208,14 @@ Public Class MeterControl
         Dim values As Byte() = Nothing
 
         'Read 1 holding register - this is the analog value
-        MBMaster.ReadHoldingRegister(3, StartAddress, 1, values)
+        MBMaster.ReadHoldingRegister(MODBUS_FUNCTION_CODE, StartAddress, MODBUS_REGISTERS_TO_READ, values)
         DigitalDisplayControl1.DigitText = GetOmegaValueFromByteArray(values)
     End Sub
 
     'Read one holding register - the @ function code = 3
     Private Sub AsyncReadHoldReg(ByVal StartAddress As UInt16)
         'Read 1 holding register - this is the analog value
-        MBMaster.ReadHoldingRegister(3, StartAddress, 1)
+        MBMaster.ReadHoldingRegister(MODBUS_FUNCTION_CODE, StartAddress, MODBUS_REGISTERS_TO_READ)
     End Sub
 
     '11, meter current value; 266, Min reading; 780, Maximum reading.
